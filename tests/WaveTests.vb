@@ -6,6 +6,7 @@ Public Class WaveTests
         w.Hyper(10.0, 1.0, 2.0)       ' H/d = 0.5, the comment's example
         Assert.Equal(5.571, w.K, 3)
         Assert.Equal(1.0 / w.K, w.Delta, 10)
+        Assert.Equal(1.0, w.L / (w.C * 10.0), 2)     ' in one period the wave travels one wave length
         w.Hyper(10.0, 1.1, 2.0)       ' H/d = 0.55 exactly: still the first formula
         Assert.Equal(5.54, w.K, 3)
         w.Hyper(10.0, 1.2, 2.0)       ' H/d = 0.6: the second formula
