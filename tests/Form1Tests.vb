@@ -79,8 +79,12 @@ Public Class Form1Tests
         Return n
     End Function
 
+    Private Shared Function IsBlue(b As Bitmap, x As Integer, y As Integer) As Boolean
+        Return b.GetPixel(x, y).B > 200 AndAlso b.GetPixel(x, y).R < 80 AndAlso b.GetPixel(x, y).G < 80
+    End Function
+
     Private Shared Function BluePixels(b As Bitmap) As Integer
-        Return Pixels(b, Function(x, y) b.GetPixel(x, y).B > 200 AndAlso b.GetPixel(x, y).R < 80 AndAlso b.GetPixel(x, y).G < 80)
+        Return Pixels(b, Function(x, y) IsBlue(b, x, y))
     End Function
 
     Private Shared Function Differing(a As Bitmap, b As Bitmap) As Integer
@@ -119,14 +123,16 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub StillFrame_DrawsWave1InTheChosenWaveform()
-        Dim shots As List(Of Bitmap)
+        Dim shots As List(Of Bitmap), fromAbove As Bitmap
         Using f = Started()
             shots = {"1", "2", "3"}.Select(Function(waveform) StillFrame(f, "Wtype", waveform)).ToList()
+            fromAbove = StillFrame(f, "Wheight1", "0.000001", "Thetaa", "0", "Phii", "0")
         End Using
-        Dim blue = shots.Select(Function(b) BluePixels(b)).ToList()
-        Assert.True(blue(0) > 1000)
+        Assert.True(BluePixels(shots(0)) > 1000)
         Assert.True(Differing(shots(0), shots(1)) > 1000)     ' crest lines and ray lines
-        Assert.True(blue(2) > Math.Max(blue(0), blue(1)))      ' both
+        Assert.Equal(0, Pixels(shots(2), Function(x, y) IsBlue(shots(2), x, y) <> (IsBlue(shots(0), x, y) OrElse IsBlue(shots(1), x, y))))  ' both
+        ' Seen from straight above (天頂角 0), a flat sea is a grid, not a line.
+        Assert.True(BluePixels(fromAbove) > 5000)
     End Sub
 
     <Fact>
