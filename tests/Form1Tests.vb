@@ -107,18 +107,18 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Animate_DrawsTheWavesAndMovesThem()
-        Dim f = Started()
-        Try
+    Public Sub Animate_DrawsTheWavesAndMovesThemUntilClear()
+        Using f = Started()
             Fill(f, FirstTry)
             Click(f, "Button2", 200)
             Dim first = Shot(f, "PictureBox1")
             Assert.True(BluePixels(first) > 1000)
             Pump(1500)
             Assert.True(Differing(first, Shot(f, "PictureBox1")) > 500)
-        Finally
-            f.Hide()        ' the animation never ends: on a disposed form its next frame would fail
-        End Try
+            Click(f, "Button2", 200)        ' started again while it runs
+            Click(f, "Button6", 1200)       ' no animation draws over the clear
+            Assert.Equal(0, BluePixels(Shot(f, "PictureBox1")))
+        End Using
     End Sub
 
     <Fact>
